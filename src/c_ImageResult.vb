@@ -49,6 +49,31 @@ Public Class c_ImageResult
     Private b_sucs As Boolean
 
     ''' <summary>
+    ''' Reads one entry of the results script, the double-quoted fields between its brackets.
+    ''' An entry that can't be read leaves Success False.
+    ''' </summary>
+    Public Sub New(ByVal Entry As String)
+        Try
+            Dim f() As String = Regex.Matches(Entry, """([^""]*)""").Select(Function(m) m.Groups(1).Value).ToArray()
+
+            s_tbnCode = f(2)
+            s_Address = f(3)
+            s_tbnSize = New Drawing.Size(Integer.Parse(f(4)), Integer.Parse(f(5)))
+            s_Description = f(6)
+            ' "640 x 480 - 45k"
+            Dim sizes() As String = f(9).Split(New String() {" x ", " - "}, StringSplitOptions.None)
+            s_Size = New Drawing.Size(Integer.Parse(sizes(0)), Integer.Parse(sizes(1)))
+            s_FileSize = sizes(2)
+            s_type = f(10)
+            s_domain = f(11)
+            s_tbnDomain = f(14)
+            b_sucs = True
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Search adds a result to its collection only when this is True.
     ''' </summary>
     Public ReadOnly Property Success() As Boolean
