@@ -102,13 +102,17 @@ Public Class c_ImageSearch
             Dim str As IO.Stream = response.GetResponseStream
             Dim reader As New IO.StreamReader(str)
 
-            Dim content As String = reader.ReadToEnd
+            Dim content As String
             Try
-                reader.Close()
-                str.Close()
-                response.Close()
-            Catch ex As Exception
+                content = reader.ReadToEnd
+            Finally
+                Try
+                    reader.Close()
+                    str.Close()
+                    response.Close()
+                Catch ex As Exception
 
+                End Try
             End Try
 
             Dim doc As MIL.Html.HtmlDocument = MIL.Html.HtmlDocument.Create(content, False)
